@@ -35,7 +35,8 @@ static class Ui
 		Call(form, handler, null, EventArgs.Empty);
 	}
 
-	// Runs the action and answers each modal dialog it opens: with answer's result (OK by default).
+	// Runs the action and answers each modal dialog it opens: with answer's result (OK by default;
+	// None leaves the dialog to close itself).
 	// Returns the text of each dialog: a message box's message, else the form's title.
 	public static List<string> Dialogs(Action action, Func<Form, DialogResult> answer = null)
 	{
@@ -46,7 +47,9 @@ static class Ui
 			foreach (Form dialog in Application.OpenForms.Cast<Form>().Where(f => f.Modal).ToList()) {
 				FieldInfo message = dialog.GetType().GetField("msgbox_text", Any);
 				shown.Add(message != null ? (string)message.GetValue(dialog) : dialog.Text);
-				dialog.DialogResult = answer == null ? DialogResult.OK : answer(dialog);
+				DialogResult result = answer == null ? DialogResult.OK : answer(dialog);
+				if (result != DialogResult.None)
+					dialog.DialogResult = result;
 			}
 		};
 		timer.Start();

@@ -36,7 +36,8 @@ Module Ui
     End Sub
 
     ' Runs the action, pumping messages until done() holds (at most 30 s), and answers each modal
-    ' dialog that opens meanwhile with answer's result (OK by default). Returns each dialog's text:
+    ' dialog that opens meanwhile with answer's result (OK by default; None leaves the dialog to
+    ' close itself). Returns each dialog's text:
     ' a message box's message, else the form's title.
     Function Dialogs(ByVal action As Action, Optional ByVal done As Func(Of Boolean) = Nothing,
                      Optional ByVal answer As Func(Of Form, DialogResult) = Nothing) As List(Of String)
@@ -47,7 +48,8 @@ Module Ui
                                    For Each dialog As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal).ToList()
                                        Dim message As FieldInfo = dialog.GetType().GetField("msgbox_text", Any)
                                        shown.Add(If(message IsNot Nothing, CStr(message.GetValue(dialog)), dialog.Text))
-                                       dialog.DialogResult = If(answer Is Nothing, DialogResult.OK, answer(dialog))
+                                       Dim result As DialogResult = If(answer Is Nothing, DialogResult.OK, answer(dialog))
+                                       If result <> DialogResult.None Then dialog.DialogResult = result
                                    Next
                                End Sub
         timer.Start()
