@@ -95,6 +95,7 @@ Public Class FormMain
             End If
         Catch ex As MailBeeException
             MessageBox.Show(ex.Message, "Error")
+            Return
         End Try
 
         Try
@@ -109,6 +110,8 @@ Public Class FormMain
 
             MessageBox.Show("Conversion completed")
         Catch ex As MailBeeException
+            MessageBox.Show(ex.Message, "Error")
+        Catch ex As UriFormatException
             MessageBox.Show(ex.Message, "Error")
         End Try
 

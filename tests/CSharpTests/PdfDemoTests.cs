@@ -159,6 +159,9 @@ public class PdfDemoTests : IDisposable
 		Control<TextBox>("textBoxLicenseKey").Text = "MN700-0123456789ABCDEF0123456789AB-CDEF";
 		string refused = Assert.Throws<MailBee.MailBeeLicenseException>(() => MailBee.Global.LicenseKey = "key").Message;
 		Assert.Equal(new[] { refused }, Convert("HtmlSource", Html));
+		// With the key box empty, the converter's own licence check refuses.
+		Control<TextBox>("textBoxLicenseKey").Text = "";
+		Assert.Equal(new[] { refused }, Convert("HtmlSource", Html));
 		Assert.False(System.IO.File.Exists(Path.Combine(folder, "out.pdf")));
 	}
 }

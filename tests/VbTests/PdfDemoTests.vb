@@ -139,6 +139,7 @@ Public Class PdfDemoTests
     Public Sub MissingFileOrSilentUrlShowsErrorAndWindowStays()
         Assert.Contains("Could not find file", Convert("File", Path.Combine(folder, "missing.html")).Single())
         Assert.Contains("Connection refused", Convert("Url", "http://127.0.0.1:1/").Single())
+        Assert.Contains("Invalid URI", Convert("Url", "not a url").Single())
         Assert.True(form.Visible)
     End Sub
 
@@ -147,6 +148,9 @@ Public Class PdfDemoTests
         Licensed(False)
         Control(Of TextBox)("textBoxLicenseKey").Text = "MN700-0123456789ABCDEF0123456789AB-CDEF"
         Dim refused As String = Assert.Throws(Of MailBee.MailBeeLicenseException)(Sub() MailBee.Global.LicenseKey = "key").Message
+        Assert.Equal({refused}, Convert("HtmlSource", Html))
+        ' With the key box empty, the converter's own licence check refuses.
+        Control(Of TextBox)("textBoxLicenseKey").Text = ""
         Assert.Equal({refused}, Convert("HtmlSource", Html))
         Assert.False(File.Exists(Path.Combine(folder, "out.pdf")))
     End Sub

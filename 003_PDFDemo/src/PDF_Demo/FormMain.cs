@@ -111,6 +111,7 @@ namespace PDF_Demo
             catch (MailBee.MailBeeException ex)
             {
                 MessageBox.Show(ex.Message, "Error");
+                return;
             }
 
             // new Uri throws UriFormatException for malformed URL text, so that is caught
