@@ -930,9 +930,8 @@ namespace AntiSpamDemo
 				return;
 			}
 				
-			// This local Imap hides the imp field, so closing the form cannot abort a folder
-			// listing through that field.
-			MailBee.ImapMail.Imap imp = new MailBee.ImapMail.Imap();
+			// Kept in the imp field, so closing the form aborts the folder listing.
+			imp = new MailBee.ImapMail.Imap();
 			MailBee.ImapMail.FolderCollection folders = null;
 				
 			// Enable logging for errors messages
@@ -1281,11 +1280,12 @@ namespace AntiSpamDemo
 			Application.DoEvents();
 			isOperationInProgress = true;
 
-			// A null list means train on every loaded message; otherwise the list holds selected
-			// row positions, used as indices into msgs.
+			// A null list means train on every listed message (an aborted scoring lists fewer rows
+			// than msgs holds); otherwise the list holds selected row positions, used as indices
+			// into msgs.
 			if (msgIndices == null) {
-				pbLoading.Maximum = msgs.Count;
-				for (int i = 0; i < msgs.Count; i++) {
+				pbLoading.Maximum = lvMessages.Items.Count;
+				for (int i = 0; i < lvMessages.Items.Count; i++) {
 					bayes.TrainFilter(msgs[i], isSpam);
 					SetYouSay(i, isSpam);
 					pbLoading.Value++;
@@ -1295,7 +1295,7 @@ namespace AntiSpamDemo
 				}
 				// Marks the database dirty only when at least one message was passed in, even if
 				// the loop was aborted early.
-				if (msgs.Count > 0)
+				if (lvMessages.Items.Count > 0)
 					isTrainingNotSaved = true;
 			}
 			else {

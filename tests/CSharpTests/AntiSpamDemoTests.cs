@@ -245,6 +245,13 @@ public class AntiSpamDemoTests : IDisposable
 		List<string> asked = Ui.Dialogs(form.Close, dialog => DialogResult.No);
 		Assert.StartsWith("Discard the training results", asked.Single());
 		Assert.False(form.IsDisposed);
+
+		// Closing during scoring, answered No, stops the scoring; Mark All then marks the rows listed.
+		Control<Label>("lStatus").TextChanged += (sender, e) => { if (((Label)sender).Text == "Scoring e-mails") form.Close(); };
+		Assert.Single(Click("bLoadMessages_Click", dialog => DialogResult.No));
+		Assert.Single(Rows());
+		Assert.Empty(Click("bMarkAllAsSpam_Click"));
+		Assert.Equal("Spam", Rows().Single()[3]);
 		Ui.Dialogs(form.Close, dialog => DialogResult.Yes);
 		Assert.True(form.IsDisposed);
 	}
