@@ -173,6 +173,7 @@ Partial Public Class FormMain
                 ' this exception. The app then exits instead of reporting an error.
                 If aborted Then
                     Application.Exit()
+                    Exit Sub
                 ElseIf imp.IsConnected Then
                     Try
                         imp.Disconnect()
@@ -274,6 +275,7 @@ Partial Public Class FormMain
             Catch e As MailBeeException
                 If aborted Then
                     Application.Exit()
+                    Exit Sub
                 ElseIf imp.IsConnected Then
                     Try
                         imp.Disconnect()
@@ -302,9 +304,11 @@ Partial Public Class FormMain
 
         ' Msg is set only when the download succeeded.
         If Not Msg Is Nothing Then
-            'Show the message.
-            Dim vm As FormViewMsg = New FormViewMsg(Msg)
-            vm.ShowDialog()
+            'Show the message on the UI thread, owned by this form.
+            Me.Invoke(New MethodInvoker(Sub()
+                                            Dim vm As FormViewMsg = New FormViewMsg(Msg)
+                                            vm.ShowDialog(Me)
+                                        End Sub))
         End If
     End Sub
 

@@ -111,11 +111,15 @@ Public Class ImapDemoTests
         Dim list As ListView = Control(Of ListView)("listViewMsgs")
         list.Items(0).Selected = True
         Dim shown As String = Nothing
+        Dim owner As Form = Nothing
         Dialogs(Sub() Click(form, "listViewMsgs_ItemActivate", list), Function() list.Enabled AndAlso shown IsNot Nothing,
                 Function(dialog)
                     shown = CType(Member(dialog, "textBoxHeaders"), TextBox).Text & vbCrLf & CType(Member(dialog, "textBoxBody"), TextBox).Text
+                    If Not dialog.InvokeRequired Then owner = dialog.Owner
                     Return DialogResult.Cancel
                 End Function)
+        ' The viewer opens on the window's own thread, owned by it.
+        Assert.Same(form, owner)
         Assert.Contains("Subject: Cheap pills, no prescription needed - limited offer", shown)
         Assert.Contains("Buy cheap pills online", shown)
         Assert.Contains(statuses, Function(s) s.StartsWith("Downloading entire message, approx. ") AndAlso s.EndsWith(" bytes of 425 received"))
