@@ -177,7 +177,7 @@ namespace SaveKey
 					}
 					case "m":
 					{
-						forConfig = true;;
+						forConfig = true;
 						break;
 					}
 					default:
